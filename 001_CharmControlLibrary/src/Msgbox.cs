@@ -116,6 +116,9 @@ namespace CharmControlLibrary
                 case MessageBoxButtons.RetryCancel:
                     mydialogresult = DialogResult.Retry;
                     break;
+                case MessageBoxButtons.OKCancel:
+                    mydialogresult = DialogResult.OK;
+                    break;
                 case MessageBoxButtons.YesNo:
                     mydialogresult = DialogResult.Yes;
                     break;
