@@ -73,7 +73,13 @@ Public Class DownloaderTests
         Dim info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MangoDownloader.exe") & """ """ & list & """ " & String.Join(" ", extra))
         info.UseShellExecute = False
         info.EnvironmentVariables("MONO_IOMAP") = "all"
-        Return Process.Start(info)
+        '读走并丢弃程序的输出（Mono 在此写出 X11 错误），以免管道写满使它停住
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        Dim downloader As Process = Process.Start(info)
+        downloader.BeginOutputReadLine()
+        downloader.BeginErrorReadLine()
+        Return downloader
     End Function
 
     Private Shared Sub WaitFor(ByVal condition As Func(Of Boolean))
