@@ -57,16 +57,19 @@ namespace CharmControlLibrary
 
         protected override void OnMouseEnter(EventArgs e)
         {
+            base.OnMouseEnter(e);
             SetButtonImage(hoverImage);
         }
 
         protected override void OnMouseLeave(EventArgs e)
         {
+            base.OnMouseLeave(e);
             SetButtonImage(normalImage);
         }
 
         protected override void OnMouseDown(MouseEventArgs mevent)
         {
+            base.OnMouseDown(mevent);
             if (mevent.Button == MouseButtons.Left)
             {
                 SetButtonImage(downImage);
@@ -75,6 +78,7 @@ namespace CharmControlLibrary
 
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
+            base.OnMouseUp(mevent);
             if (mevent.Button == MouseButtons.Left)
             {
                 SetButtonImage(hoverImage);

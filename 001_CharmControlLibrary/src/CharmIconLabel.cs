@@ -56,6 +56,9 @@ namespace CharmControlLibrary
             set
             {
                 pointPosition = value;
+                Location = pointPosition;
+                // The cut is taken at Left and Top, so Paint must take it again at the new place.
+                BackgroundImage = null;
                 Paint(state);
             }
         }
@@ -163,6 +166,7 @@ namespace CharmControlLibrary
         /// <param name="e"></param>
         protected override void OnMouseEnter(EventArgs e)
         {
+            base.OnMouseEnter(e);
             if (type == IconType.CheckBox)
             {
                 // Only Checked_Normal becomes Checked_Hover. Any other state becomes
@@ -185,9 +189,10 @@ namespace CharmControlLibrary
         /// <param name="e"></param>
         protected override void OnMouseLeave(EventArgs e)
         {
+            base.OnMouseLeave(e);
             if (type == IconType.CheckBox)
             {
-                if (state == IconState.Checked_Hover)
+                if (state == IconState.Checked_Hover || state == IconState.Checked_Normal)
                 {
                     state = IconState.Checked_Normal;
                 }
@@ -205,10 +210,11 @@ namespace CharmControlLibrary
         /// <param name="e"></param>
         protected override void OnMouseUp(MouseEventArgs e)
         {
+            base.OnMouseUp(e);
             if (type == IconType.CheckBox)
             {
-                // The toggle reads the hover state, so it relies on OnMouseEnter having run first.
-                if (state == IconState.Checked_Hover)
+                // The toggle reads either checked state, so Checked set while hovering still toggles.
+                if (state == IconState.Checked_Hover || state == IconState.Checked_Normal)
                 {
                     state = IconState.Unchecked_Hover;
                     bChecked = false;
@@ -231,7 +237,8 @@ namespace CharmControlLibrary
         private new void Paint(IconState state)
         {
             //获取字符串的长度
-            using (Graphics g = Graphics.FromImage(new Bitmap(100, 30)))
+            using (Bitmap measure = new Bitmap(100, 30))
+            using (Graphics g = Graphics.FromImage(measure))
             {
                 SizeF sizef = g.MeasureString(txtText, fontText);
                 // Width is 30 plus the rounded text width, and height is fixed at 25. Text
@@ -270,17 +277,22 @@ namespace CharmControlLibrary
                         break;
                 }
             }
-            // The cut is taken only on the first paint, and later paints draw over that same cut.
-            if (BackgroundImage == null)
+            // The cut is taken on the first paint and again whenever the text has changed the size;
+            // other paints draw over that same cut.
+            if (BackgroundImage == null || BackgroundImage.Size != Size)
                 BackgroundImage = ImageOperation.GetPartOfImage(imgBKG, Width, Height, Left, Top);
             Bitmap map = new Bitmap(BackgroundImage);
             using (Graphics g = Graphics.FromImage(map))
+            using (Brush brush = new SolidBrush(colorText))
             {
                 g.DrawImage(imgIcon, new Rectangle(point, size));
                 // intY is the horizontal offset and intX the vertical one. Text starts at x 25 for
                 // Title or 22 for CheckBox, with y at 4.
-                g.DrawString(txtText, fontText, new SolidBrush(colorText), new Point(intY, intX));
+                g.DrawString(txtText, fontText, brush, new Point(intY, intX));
             }
+            // The old Image is always an earlier map of this method, so it can be freed.
+            if (Image != null)
+                Image.Dispose();
             Image = map;
         }
         

@@ -145,8 +145,7 @@ namespace CharmControlLibrary
         /// <param name="e"></param>
         protected override void OnMouseEnter(EventArgs e)
         {
-            // The base method is not called, so this control's own MouseEnter event is not raised;
-            // the same holds for the other mouse overrides below.
+            base.OnMouseEnter(e);
             SetButtonImage(SysButton.ButtonState.Hover);
         }
 
@@ -156,6 +155,7 @@ namespace CharmControlLibrary
         /// <param name="e"></param>
         protected override void OnMouseLeave(EventArgs e)
         {
+            base.OnMouseLeave(e);
             SetButtonImage(SysButton.ButtonState.Normal);
         }
 
@@ -165,6 +165,7 @@ namespace CharmControlLibrary
         /// <param name="mevent"></param>
         protected override void OnMouseDown(MouseEventArgs mevent)
         {
+            base.OnMouseDown(mevent);
             // Only the left button shows the pressed image; other buttons leave the current image
             // as it is.
             if (mevent.Button == System.Windows.Forms.MouseButtons.Left)
@@ -178,6 +179,7 @@ namespace CharmControlLibrary
         /// <param name="mevent"></param>
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
+            base.OnMouseUp(mevent);
             if (mevent.Button == System.Windows.Forms.MouseButtons.Left)
             {
                 // Back to Hover rather than Normal, since the pointer is taken to be still over

@@ -149,6 +149,7 @@ namespace CharmControlLibrary
             inputTextBox.MouseLeave    += new EventHandler(OnMouseLeave);
             inputTextBox.KeyPress      += new KeyPressEventHandler(OnKeyPress);
             inputTextBox.LostFocus     += new EventHandler(OnLostFocus);
+            inputTextBox.GotFocus      += new EventHandler(OnGotFocus);
 
             this.Controls.Add(inputTextBox);
             #endregion
@@ -212,6 +213,20 @@ namespace CharmControlLibrary
                         o.Handled = true;
                     }
                     break;
+            }
+        }
+
+        /// <summary>
+        /// 控件获得焦点：从键盘进入时同样清除水印
+        /// </summary>
+        /// <param name="e"></param>
+        /// <param name="o"></param>
+        private void OnGotFocus(object e, EventArgs o)
+        {
+            if (waterMark != null && String.Equals(inputTextBox.Text, waterMark))
+            {
+                inputTextBox.Text = String.Empty;
+                inputTextBox.ForeColor = Color.Black;
             }
         }
 

@@ -143,6 +143,7 @@ namespace CharmControlLibrary.Tests
         {
             Bitmap background = new Bitmap(300, 100);
             background.SetPixel(20, 10, Color.Blue);
+            background.SetPixel(60, 30, Color.Red);
             Bitmap icon = new Bitmap(16, 16);
             using (Graphics g = Graphics.FromImage(icon)) g.Clear(Color.Lime);
             Font font = new Font(FontFamily.GenericSansSerif, 9f);
@@ -153,10 +154,14 @@ namespace CharmControlLibrary.Tests
             int width = label.Width;
             label.Text = "a much longer text";
             Assert.True(label.Width > width);
+            Assert.Equal(label.Size, label.Image.Size);
+            label.Position = new Point(60, 30);
+            Assert.Equal(new Point(60, 30), label.Location);
+            Assert.Equal(Color.Red.ToArgb(), Corner(label).ToArgb());
             label.SetState(icon, "x");
             Assert.True(label.Width < width);
-            label.CustomIconPosition = new Point(40, 5);
-            Assert.Equal(Color.Lime.ToArgb(), ((Bitmap)label.Image).GetPixel(45, 10).ToArgb());
+            label.CustomIconPosition = new Point(20, 5);
+            Assert.Equal(Color.Lime.ToArgb(), ((Bitmap)label.Image).GetPixel(22, 10).ToArgb());
         }
 
         [Fact]
@@ -191,6 +196,9 @@ namespace CharmControlLibrary.Tests
             Assert.Equal("", box.Text);
             Raise(inner, "OnMouseLeave", EventArgs.Empty);
             Assert.Equal("digits", box.Text);
+            Raise(inner, "OnGotFocus", EventArgs.Empty);
+            Assert.Equal("", box.Text);
+            Assert.Equal(Color.Black, inner.ForeColor);
             box.SetText("12");
             Assert.Equal(Color.Black, inner.ForeColor);
             Assert.Equal(new[] { false, false, true, true }, "7\ba ".Select(c => Pressed(inner, c)));
