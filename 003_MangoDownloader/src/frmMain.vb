@@ -6,6 +6,7 @@ Public Class frmMain
     Private booFinish As Boolean = False            '下载是否完成
     Private booAutoExit As Boolean = False          '是否用于后台更新并自动退出
     Dim Notify As New NotifyIcon
+    Private uiContext As Threading.SynchronizationContext  '界面线程，下载线程经它修改控件
 
     Private Sub frmMain_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If booFinish = False Then
@@ -15,6 +16,7 @@ Public Class frmMain
                 Exit Sub
             End If
         End If
+        Notify.Dispose()
     End Sub
 
     '响应窗体加载事件 -> 设置窗体属性
@@ -28,8 +30,10 @@ Public Class frmMain
         Dim CommandParams() As String = Environment.GetCommandLineArgs
         If UBound(CommandParams) > 1 Then
             If CommandParams(2) = "N" Then
-                Me.Visible = False
+                '改变 ShowInTaskbar 会重建窗体，故先设置它再隐藏；Load 之后窗体仍会显示，所以显示后再隐藏一次
                 Me.ShowInTaskbar = False
+                Me.Visible = False
+                Me.BeginInvoke(New MethodInvoker(AddressOf Me.Hide))
                 booAutoExit = True
                 Notify.ShowBalloonTip(100, "在线升级提示", "更新程序正在后台运行，请勿强行关闭或退出软件！", ToolTipIcon.Info)
             End If
@@ -71,6 +75,7 @@ Public Class frmMain
             Next
             pbTotalProgress.Maximum = DownloadInformation.Length - 1
 
+            uiContext = Threading.SynchronizationContext.Current
             Dim delegateWorker As New System.Threading.Thread(AddressOf _DownloadFile)
             delegateWorker.IsBackground = True
             delegateWorker.Start()
@@ -90,9 +95,9 @@ Public Class frmMain
             _Downloader = New WebFileDownloader()
             For intFileIndex = 0 To lvitems.Count - 1
                 intDownloadIndex = intFileIndex
-                lsvDownloadFileList.Items(intDownloadIndex).SubItems(4).Text = "获取中..."
+                uiContext.Send(Sub() lsvDownloadFileList.Items(intDownloadIndex).SubItems(4).Text = "获取中...", Nothing)
                 _Downloader.DownloadFileWithProgress(lvitems(intDownloadIndex).SubItems(2).Text + "\" + lvitems(intDownloadIndex).SubItems(1).Text, lvitems(intDownloadIndex).SubItems(3).Text + "\" + lvitems(intDownloadIndex).SubItems(1).Text)
-                pbTotalProgress.Value += 1
+                uiContext.Send(Sub() pbTotalProgress.Value += 1, Nothing)
             Next
             booFinish = True
             If booAutoExit = False Then
@@ -101,7 +106,7 @@ Public Class frmMain
                 Notify.ShowBalloonTip(100, "在线升级完成", "程序已完成后台升级！", ToolTipIcon.Info)
             End If
 
-            Application.Exit()
+            uiContext.Send(Sub() Application.Exit(), Nothing)
             Notify.Dispose()
 
         Catch ex As Exception
@@ -112,6 +117,11 @@ Public Class frmMain
 
     '文件下载数据发生变化事件处理函数
     Private Sub _Downloader_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles _Downloader.AmountDownloadedChanged
+        '事件在下载线程上引发，控件只在界面线程上修改
+        If Me.InvokeRequired Then
+            uiContext.Send(Sub() _Downloader_AmountDownloadedChanged(iNewProgress), Nothing)
+            Exit Sub
+        End If
         If String.Equals(lsvDownloadFileList.Items(intDownloadIndex).SubItems(5).Text, CStr(CInt((iNewProgress / intCurrentSize) * 100)) + "%") = False Then
             '根据传入参数，发生变化，则调整传入数值，前提是该表格中的值不等于已知的值
             lsvDownloadFileList.Items(intDownloadIndex).SubItems(5).Text = CStr(CInt((iNewProgress / intCurrentSize) * 100)) + "%"
@@ -120,12 +130,20 @@ Public Class frmMain
 
     '文件下载大小发生变化事件处理函数
     Private Sub _Downloader_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles _Downloader.FileDownloadSizeObtained
+        If Me.InvokeRequired Then
+            uiContext.Send(Sub() _Downloader_FileDownloadSizeObtained(iFileSize), Nothing)
+            Exit Sub
+        End If
         intCurrentSize = iFileSize
         lsvDownloadFileList.Items(intDownloadIndex).SubItems(4).Text = WebFileDownloader.FormatFileSize(iFileSize)
     End Sub
 
     '文件下载完成
     Private Sub _Downloader_FileDownloadComplete() Handles _Downloader.FileDownloadComplete
+        If Me.InvokeRequired Then
+            uiContext.Send(Sub() _Downloader_FileDownloadComplete(), Nothing)
+            Exit Sub
+        End If
         lsvDownloadFileList.Items(intDownloadIndex).SubItems(5).Text = "下载完成"
     End Sub
 End Class

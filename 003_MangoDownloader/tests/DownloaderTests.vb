@@ -115,6 +115,20 @@ Public Class DownloaderTests
         End Using
     End Sub
 
+    '标题为 title 的窗口中是否有一个映射在屏幕上（用 x11-utils 的 xwininfo 询问 X 服务器）
+    Private Shared Function WindowShown(ByVal title As String) As Boolean
+        Return XWinInfo("-root -tree").Split(CChar(vbLf)).Where(Function(line) line.Contains("""" & title & """")).
+            Any(Function(line) XWinInfo("-id " & line.Trim().Split(" "c)(0)).Contains("IsViewable"))
+    End Function
+
+    Private Shared Function XWinInfo(ByVal arguments As String) As String
+        Dim info As New ProcessStartInfo("xwininfo", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True, .StandardOutputEncoding = Text.Encoding.UTF8}
+        Using tool As Process = Process.Start(info)
+            Return tool.StandardOutput.ReadToEnd()
+        End Using
+    End Function
+
+    '以 N 启动：出错后程序停在错误提示上，主窗体一直隐藏
     <Fact>
     Public Sub AFailedDownloadStopsTheFilesAfterIt()
         Using server As FileServer = ServeBoth(), downloader As Process = StartDownloader(server, {"missing.bin", "b.txt"}, "N")
@@ -123,6 +137,7 @@ Public Class DownloaderTests
                 Threading.Thread.Sleep(3000)
                 Assert.Equal({"missing.bin"}, server.Requests)
                 Assert.False(downloader.HasExited)
+                Assert.False(WindowShown("芒果下载器"))
             Finally
                 If Not downloader.HasExited Then downloader.Kill()
             End Try
