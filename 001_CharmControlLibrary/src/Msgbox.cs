@@ -56,10 +56,10 @@ namespace CharmControlLibrary
 
         private DialogResult mydialogresult;
 
-        //确定
-        private CharmButton btnOk;
-        private CharmButton btnYes;
-        private CharmButton btnNo;
+        //左、中、右三个按钮
+        private CharmButton btnLeft;
+        private CharmButton btnMiddle;
+        private CharmButton btnRight;
 
         #endregion
 
@@ -91,7 +91,7 @@ namespace CharmControlLibrary
         /// <summary>
         /// Handles the first, left-hand slot, which only AbortRetryIgnore and YesNoCancel fill.
         /// </summary>
-        private void btnYes_Click(object sender, System.EventArgs e)
+        private void btnLeft_Click(object sender, System.EventArgs e)
         {
             switch (this.BtnType)
             {
@@ -108,7 +108,7 @@ namespace CharmControlLibrary
         /// <summary>
         /// Handles the middle slot. For YesNo the middle button is "是", hence Yes.
         /// </summary>
-        private void btnNo_Click(object sender, System.EventArgs e)
+        private void btnMiddle_Click(object sender, System.EventArgs e)
         {
             switch (this.BtnType)
             {
@@ -133,7 +133,7 @@ namespace CharmControlLibrary
         /// Handles the right-hand slot, which every button set fills. It holds the lone OK button,
         /// "忽略" for AbortRetryIgnore, the Cancel of each cancel set, and "否" for YesNo.
         /// </summary>
-        private void btnOK_Click(object sender, System.EventArgs e)
+        private void btnRight_Click(object sender, System.EventArgs e)
         {
             switch (this.BtnType)
             {
@@ -221,64 +221,61 @@ namespace CharmControlLibrary
 
 
                 //button add
-                this.btnOk = null;
-                this.btnYes = null;
-                this.btnNo = null;
+                this.btnLeft = null;
+                this.btnMiddle = null;
+                this.btnRight = null;
 
                 this.BtnType = buttons;
                 switch (this.BtnType)
                 {
                     case MessageBoxButtons.AbortRetryIgnore:
-                        btnOk = new CharmButton("终止", Btn1Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnYes = new CharmButton("重试", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnNo = new CharmButton("忽略", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnLeft = new CharmButton("终止", Btn1Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnMiddle = new CharmButton("重试", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("忽略", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                     // A lone OK button sits in the right-hand slot, so it shares the handler of
                     // the other sets' last button.
                     case MessageBoxButtons.OK:
-                        btnNo = new CharmButton("确定", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("确定", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                     case MessageBoxButtons.OKCancel:
-                        btnYes = new CharmButton("确定", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnNo = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnMiddle = new CharmButton("确定", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                     case MessageBoxButtons.RetryCancel:
-                        btnYes = new CharmButton("重试", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnNo = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnMiddle = new CharmButton("重试", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                     case MessageBoxButtons.YesNo:
-                        btnYes = new CharmButton("是", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnNo = new CharmButton("否", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnMiddle = new CharmButton("是", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("否", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                     case MessageBoxButtons.YesNoCancel:
-                        btnOk = new CharmButton("是", Btn1Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnYes = new CharmButton("否", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
-                        btnNo = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnLeft = new CharmButton("是", Btn1Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnMiddle = new CharmButton("否", Btn2Location, CharmButton.ButtonType.Size_06922, Color.Black);
+                        btnRight = new CharmButton("取消", Btn3Location, CharmButton.ButtonType.Size_06922, Color.Black);
                         break;
                 }
 
-                if (btnOk != null)
+                if (btnLeft != null)
                 {
-                    this.Controls.Add(btnOk);
-                    // The buttons are wired by slot, not by field name. The first slot (btnOk,
-                    // Btn1Location) goes to btnYes_Click, the second (btnYes) to btnNo_Click, and
-                    // the third (btnNo) to btnOK_Click.
-                    btnOk.Click += new CharmButton.ClickEventHandler(btnYes_Click);
+                    this.Controls.Add(btnLeft);
+                    btnLeft.Click += new CharmButton.ClickEventHandler(btnLeft_Click);
                 }
-                if (btnYes != null)
+                if (btnMiddle != null)
                 {
-                    this.Controls.Add(btnYes);
-                    btnYes.Click += new CharmButton.ClickEventHandler(btnNo_Click);
+                    this.Controls.Add(btnMiddle);
+                    btnMiddle.Click += new CharmButton.ClickEventHandler(btnMiddle_Click);
                 }
-                if (btnNo != null)
+                if (btnRight != null)
                 {
-                    this.Controls.Add(btnNo);
-                    btnNo.Click += new CharmButton.ClickEventHandler(btnOK_Click);
+                    this.Controls.Add(btnRight);
+                    btnRight.Click += new CharmButton.ClickEventHandler(btnRight_Click);
                 }
             }
             finally
             {
-                if ((g != null))
+                if (g != null)
                 {
                     g.Dispose();
                 }
