@@ -110,7 +110,6 @@ namespace CharmControlLibrary
             txtText = text;
             fontText = font;
             colorText = color;
-            pointPosition = point;
             // Copies the background so later changes to the caller's image do not reach this
             // control.
             this.imgBKG = new Bitmap(imgBKG) ;
@@ -124,7 +123,6 @@ namespace CharmControlLibrary
             txtText = text;
             colorText = color;
             this.fontText = font;
-            pointPosition = point;
             this.imgBKG = new Bitmap(imgBKG);
             this.type = iconType;
             this.state = iconState;
@@ -245,8 +243,8 @@ namespace CharmControlLibrary
                 // measuring 60.4 gives a size of 90 by 25.
                 Size = new Size(30 + Convert.ToInt32(sizef.Width), 25);
             }
-            int intY = 25;
-            int intX = 4;
+            int intX = 25;
+            int intY = 4;
             Point point = new Point(5, 5);
             // A custom icon position is used only when its X is above zero. It also applies only
             // to Title, because the checkbox branch resets point to (4, 4).
@@ -257,8 +255,8 @@ namespace CharmControlLibrary
             {
                 point = new Point(4, 4);
                 size = new Size(17, 17);
-                intY = 22;
-                intX = 4;
+                intX = 22;
+                intY = 4;
                 switch (state)
                 {
                     case IconState.Unchecked_Normal:
@@ -286,9 +284,8 @@ namespace CharmControlLibrary
             using (Brush brush = new SolidBrush(colorText))
             {
                 g.DrawImage(imgIcon, new Rectangle(point, size));
-                // intY is the horizontal offset and intX the vertical one. Text starts at x 25 for
-                // Title or 22 for CheckBox, with y at 4.
-                g.DrawString(txtText, fontText, brush, new Point(intY, intX));
+                // Text starts at x 25 for Title or 22 for CheckBox, with y at 4.
+                g.DrawString(txtText, fontText, brush, new Point(intX, intY));
             }
             // The old Image is always an earlier map of this method, so it can be freed.
             if (Image != null)
