@@ -198,8 +198,8 @@ namespace CharmControlLibrary
         /// <summary>
         /// 根据按钮状态设置按钮图片
         /// </summary>
-        /// <param name="e"></param>
-        private void SetButtonImage(SysButton.ButtonState e)
+        /// <param name="state"></param>
+        private void SetButtonImage(SysButton.ButtonState state)
         {
             // The current image is always a copy made below, so disposing it frees only that copy
             // and leaves the shared normal, hover and down images usable.
@@ -207,7 +207,7 @@ namespace CharmControlLibrary
             {
                 Image.Dispose();
             }
-            switch (e)
+            switch (state)
             {
                 case SysButton.ButtonState.Normal:
                     {

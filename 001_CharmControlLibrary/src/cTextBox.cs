@@ -159,9 +159,9 @@ namespace CharmControlLibrary
         /// <summary>
         /// 鼠标进入事件
         /// </summary>
+        /// <param name="sender"></param>
         /// <param name="e"></param>
-        /// <param name="o"></param>
-        private void OnMouseEnter(object e, EventArgs o)
+        private void OnMouseEnter(object sender, EventArgs e)
         {
             Image = frameBorderEffect_hover;
 
@@ -177,9 +177,9 @@ namespace CharmControlLibrary
         /// <summary>
         /// 鼠标离开事件
         /// </summary>
+        /// <param name="sender"></param>
         /// <param name="e"></param>
-        /// <param name="o"></param>
-        private void OnMouseLeave(object e, EventArgs o)
+        private void OnMouseLeave(object sender, EventArgs e)
         {
             Image = frameBorderEffect_normal;
 
@@ -195,22 +195,22 @@ namespace CharmControlLibrary
         /// <summary>
         /// 键盘输入事件
         /// </summary>
+        /// <param name="sender"></param>
         /// <param name="e"></param>
-        /// <param name="o"></param>
-        private void OnKeyPress(object e, KeyPressEventArgs o)
+        private void OnKeyPress(object sender, KeyPressEventArgs e)
         {
             switch (textBoxType)
             {
                 case InputType.ReadOnly:
-                    o.Handled = true;     //制止任何键
+                    e.Handled = true;     //制止任何键
                     break;
 
                 case InputType.Integer:
                     // 8 is the backspace character, let through so digits can be erased.
                     // char.IsDigit also accepts non-ASCII decimal digits.
-                    if (!(char.IsDigit(o.KeyChar) || o.KeyChar == 8))
+                    if (!(char.IsDigit(e.KeyChar) || e.KeyChar == 8))
                     {
-                        o.Handled = true;
+                        e.Handled = true;
                     }
                     break;
             }
@@ -219,9 +219,9 @@ namespace CharmControlLibrary
         /// <summary>
         /// 控件获得焦点：从键盘进入时同样清除水印
         /// </summary>
+        /// <param name="sender"></param>
         /// <param name="e"></param>
-        /// <param name="o"></param>
-        private void OnGotFocus(object e, EventArgs o)
+        private void OnGotFocus(object sender, EventArgs e)
         {
             if (waterMark != null && String.Equals(inputTextBox.Text, waterMark))
             {
@@ -233,9 +233,9 @@ namespace CharmControlLibrary
         /// <summary>
         /// 控件失去焦点
         /// </summary>
+        /// <param name="sender"></param>
         /// <param name="e"></param>
-        /// <param name="o"></param>
-        private void OnLostFocus(object e, EventArgs o)
+        private void OnLostFocus(object sender, EventArgs e)
         { 
             if(waterMark != null && String.Equals(inputTextBox.Text, String.Empty))
             {
