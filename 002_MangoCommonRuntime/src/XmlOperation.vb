@@ -21,7 +21,7 @@ Public Class XmlOperation
         ' "//" takes the first matching node at any depth; later duplicates are ignored.
         nodez = XmlDoc.SelectSingleNode("//" & Node)
         nodex = nodez.SelectSingleNode(Element)
-        GetElement = nodex.InnerText.ToString
+        GetElement = nodex.InnerText
         Exit Function
 err_:
         GetElement = "$"
